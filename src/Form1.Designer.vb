@@ -72,6 +72,7 @@ Partial Class Form1
         '
         'buttonSave
         '
+        Me.buttonSave.Enabled = False
         Me.buttonSave.Location = New System.Drawing.Point(116, 3)
         Me.buttonSave.Name = "buttonSave"
         Me.buttonSave.Size = New System.Drawing.Size(107, 22)
@@ -88,6 +89,7 @@ Partial Class Form1
         '
         'buttonStreamToWSQ
         '
+        Me.buttonStreamToWSQ.Enabled = False
         Me.buttonStreamToWSQ.Location = New System.Drawing.Point(116, 31)
         Me.buttonStreamToWSQ.Name = "buttonStreamToWSQ"
         Me.buttonStreamToWSQ.Size = New System.Drawing.Size(107, 22)
