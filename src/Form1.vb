@@ -160,7 +160,9 @@ Public Class Form1
         ' show file properties dialog
         WSQ_library_native_methods.pSetShowFilePropertiesDialog(1)
         ' save currently displayed image with selected file name and type
-        Dim return_ As Short = CShort(WSQ_library_native_methods.pSaveBMPToFile(New Bitmap(OutputPicture.Image).GetHbitmap(), SaveFileDialog1.FileName, SaveFileDialog1.FilterIndex))
+        Using temp_bitmap As New Bitmap(OutputPicture.Image)
+            Dim return_ As Short = CShort(WSQ_library_native_methods.pSaveBMPToFile(temp_bitmap.GetHbitmap(), SaveFileDialog1.FileName, SaveFileDialog1.FilterIndex))
+        End Using
         Return
     End Sub
 
@@ -194,6 +196,10 @@ Public Class Form1
         ' read bytes from WSQ file to byte array
         input_data_stream = binary_reader.ReadBytes(CInt(file_size))
 
+        ' close all streams
+        binary_reader.Close()
+        fstream.Close()
+
         ' The mirror loop in buttonStreamToWSQ_Click reads output_data_stream, pwidth and pheight,
         ' so it depends on this handler having run first. CInt overflows for files larger than
         ' Integer.MaxValue bytes.
@@ -208,15 +214,11 @@ Public Class Form1
         OutputPicture.Image = Image.FromHbitmap(hbitmap_)
 
         ' save WSQ file to disk to have a look at it
-        WSQ_library_native_methods.pSaveWSQByteArrayToImageFile(input_data_stream, CInt(file_size), "\\Storage Card\\output.jpg", 5)
+        WSQ_library_native_methods.pSaveWSQByteArrayToImageFile(input_data_stream, CInt(file_size), "\Storage Card\output.jpg", 5)
 
         MsgBox("WSQ file was loaded into memory stream and decompressed into another memory stream." + vbCrLf _
                + "Now please press button ""stream -> WSQ"" to compress memory stream and save it to file." + vbCrLf _
                + "WSQ compressed byte array was converted to HBITMAP for showing on screen.")
-
-        ' close all streams
-        binary_reader.Close()
-        fstream.Close()
 
         ' Update state of form by enabling
         ' button to store current image
@@ -282,12 +284,10 @@ Public Class Form1
         Next
 
 
-        ' The file stream below is opened with FileMode.CreateNew, which throws an IOException if
-        ' the chosen file already exists.
         WSQ_library_native_methods.pWSQ_encode_stream(input_data_stream2, pwidth, pheight, bitrate, ppi, comment_text, output_data_stream2, output_data_size)
 
         ' Open file stream
-        Dim fstream As New System.IO.FileStream(WSQ_file_save.FileName, IO.FileMode.CreateNew)
+        Dim fstream As New System.IO.FileStream(WSQ_file_save.FileName, IO.FileMode.Create)
         ' Open binary writer with file stream
         Dim binary_writer As New System.IO.BinaryWriter(fstream)
         ' Write blocks of bytes aka WSQ stream to file

@@ -114,9 +114,13 @@ Public Class JobTests
     <Fact>
     Public Sub Stream_to_WSQ_writes_the_decoded_picture_turned_by_180_degrees()
         Press(window, "buttonWSQtoStream", SavedInput())
-        Dim turned As String = Path.Combine(folder, "turned.wsq")
-        Assert.StartsWith("Memory stream was compressed", Press(window, "buttonStreamToWSQ", turned).Last())
-        Assert.Equal(InputLevels().Reverse(), ReopenedLevels(turned))
+        ' The second name is taken by an older file, which the dialog asks to replace.
+        Dim replaced As String = Path.Combine(folder, "replaced.wsq")
+        File.WriteAllText(replaced, "older file")
+        For Each turned As String In {Path.Combine(folder, "turned.wsq"), replaced}
+            Assert.StartsWith("Memory stream was compressed", Press(window, "buttonStreamToWSQ", turned).Last())
+            Assert.Equal(InputLevels().Reverse(), ReopenedLevels(turned))
+        Next
     End Sub
 
     <Fact>

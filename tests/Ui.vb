@@ -9,8 +9,8 @@ Public Module Ui
     ''' <summary>
     ''' Each file dialog gets the next of file_names typed into its file-name box, with the entry of
     ''' its type list whose pattern fits the name's extension, and is confirmed; a dialog that no
-    ''' name is left for is cancelled. Each message box is closed. Returns what was met, in order:
-    ''' a dialog's title, a message box's text.
+    ''' name is left for is cancelled. Each message box is answered with its first button (OK,
+    ''' Yes). Returns what was met, in order: a dialog's title, a message box's text.
     ''' </summary>
     Public Function Press(ByVal window As Form, ByVal button As String, ByVal ParamArray file_names As String()) As List(Of String)
         Dim met As New List(Of String)
@@ -21,7 +21,7 @@ Public Module Ui
                 For Each modal As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
                     If modal.GetType().Name = "MessageBoxForm" Then
                         met.Add(CStr(modal.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(modal)))
-                        modal.Close()
+                        modal.Controls.OfType(Of Button)().First().PerformClick()
                         Continue For
                     End If
                     Dim controls As List(Of Control) = modal.Controls.Cast(Of Control)().ToList()
