@@ -250,35 +250,33 @@ Public Class Form1
         'encoding
 
         Dim output_data_size As Integer
-        Dim temp_colIncr As Integer
-        Dim temp_rowIncr As Integer
+        Dim source_row_start As Integer
+        Dim target_row_start As Integer
 
         ' input_data_stream2 will be the input to the WSQ encoder
 
 
         input_data_stream2 = New Byte(pwidth * pheight) {}
 
-        Dim temp As Integer = 0
+        Dim source_index As Integer = 0
 
         ' Mirrors both axes, which turns the image by 180 degrees: source pixel (row, col) goes to
         ' (pheight - row - 1, pwidth - col - 1). With pwidth 4 and pheight 3, index 0 goes to 2*4
         ' + 3 = 11, and index 5 (row 1, col 1) goes to 1*4 + 2 = 6.
         For row As Integer = 0 To pheight - 1
 
-            ' temp_colIncr is the start of the source row and temp_rowIncr is the start of the
-            ' mirrored target row, despite the names.
-            temp_colIncr = pwidth * row
-            temp_rowIncr = pwidth * (pheight - row - 1)
+            source_row_start = pwidth * row
+            target_row_start = pwidth * (pheight - row - 1)
 
             For col As Integer = 0 To pwidth - 1
 
 
-                temp = temp_colIncr + col
-                Dim temp2 As Integer = temp_rowIncr + (pwidth - col - 1)
+                source_index = source_row_start + col
+                Dim target_index As Integer = target_row_start + (pwidth - col - 1)
 
                 ' One byte per pixel is copied, so output_data_stream must hold at least pwidth *
                 ' pheight bytes, or an IndexOutOfRangeException is thrown.
-                input_data_stream2(temp2) = output_data_stream(temp)
+                input_data_stream2(target_index) = output_data_stream(source_index)
             Next
 
         Next
