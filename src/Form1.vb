@@ -161,9 +161,8 @@ Public Class Form1
         WSQ_library_native_methods.pSetShowFilePropertiesDialog(1)
         ' save currently displayed image with selected file name and type
         Using temp_bitmap As New Bitmap(OutputPicture.Image)
-            Dim return_ As Short = CShort(WSQ_library_native_methods.pSaveBMPToFile(temp_bitmap.GetHbitmap(), SaveFileDialog1.FileName, SaveFileDialog1.FilterIndex))
+            WSQ_library_native_methods.pSaveBMPToFile(temp_bitmap.GetHbitmap(), SaveFileDialog1.FileName, SaveFileDialog1.FilterIndex)
         End Using
-        Return
     End Sub
 
     ''' <summary>
@@ -206,8 +205,6 @@ Public Class Form1
         WSQ_library_native_methods.pWSQ_decode_stream(input_data_stream, CInt(file_size), output_data_stream, pwidth, pheight, ppi, comment_text)
 
         'storing in a bitmap
-
-        Dim bmp_size As Integer = pheight * pwidth
 
         ' displays input_data_stream
         hbitmap_ = WSQ_library_native_methods.pCreateBMPFromWSQByteArray(input_data_stream, CInt(file_size))
